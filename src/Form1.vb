@@ -72,54 +72,54 @@ Public Class Form1
                     argStr &= arg & " "
                 End If
 
-                ' Switches match anywhere in the upper-cased argument, and the value is read from
+                ' Switches match at the start of the upper-cased argument, and the value is read from
                 ' just after the "=". Mid is 1-based, so "/xml=" (5 characters) starts the value
                 ' at 6 and "/targetfile=" (12) at 13. "/tf=C:\a.config" yields "C:\a.config".
-                If InStr(arg.ToUpper, "/XML") <> 0 Then
+                If InStr(arg.ToUpper, "/XML") = 1 Then
                     xmlFileName = Mid(arg, 6)
                 End If
 
-                If InStr(arg.ToUpper, "/TARGETFILE") <> 0 Then
+                If InStr(arg.ToUpper, "/TARGETFILE") = 1 Then
                     targetFileLoc = Mid(arg, 13)
                 End If
 
-                If InStr(arg.ToUpper, "/TF") <> 0 Then
+                If InStr(arg.ToUpper, "/TF") = 1 Then
                     targetFileLoc = Mid(arg, 5)
                 End If
 
-                If InStr(arg.ToUpper, "/SOURCEFILE") <> 0 Then
+                If InStr(arg.ToUpper, "/SOURCEFILE") = 1 Then
                     sourceFileName = Mid(arg, 13)
                 End If
-                If InStr(arg.ToUpper, "/SF") <> 0 Then
+                If InStr(arg.ToUpper, "/SF") = 1 Then
                     sourceFileName = Mid(arg, 5)
                 End If
 
-                If InStr(arg.ToUpper, "/OUTPUTFILE") <> 0 Then
+                If InStr(arg.ToUpper, "/OUTPUTFILE") = 1 Then
                     outputFile = Mid(arg, 13)
                 End If
 
-                If InStr(arg.ToUpper, "/OF") <> 0 Then
+                If InStr(arg.ToUpper, "/OF") = 1 Then
                     outputFile = Mid(arg, 5)
                 End If
 
-                If InStr(arg.ToUpper, "/RESTOREFILE") <> 0 Then
+                If InStr(arg.ToUpper, "/RESTOREFILE") = 1 Then
                     restoreFile = Mid(arg, 14)
                 End If
-                If InStr(arg.ToUpper, "/RF") <> 0 Then
+                If InStr(arg.ToUpper, "/RF") = 1 Then
                     restoreFile = Mid(arg, 5)
                 End If
 
                 ' "/LOGFILE" is tested first because it also contains "/L". The ElseIf keeps the
                 ' shorter form from reading the value at the wrong offset. Without a value, the
                 ' log name is generated after the loop.
-                If InStr(arg.ToUpper, "/LOGFILE") <> 0 Then
+                If InStr(arg.ToUpper, "/LOGFILE") = 1 Then
                     logfileLoc = Mid(arg, 10)
                     createLog = True
-                ElseIf InStr(arg.ToUpper, "/L") <> 0 Then
+                ElseIf InStr(arg.ToUpper, "/L") = 1 Then
                     logfileLoc = Mid(arg, 4)
                     createLog = True
                 End If
-                If InStr(arg.ToUpper, "/SILENT") <> 0 Then
+                If InStr(arg.ToUpper, "/SILENT") = 1 Then
                     silent = True
                 End If
             Next
@@ -260,6 +260,7 @@ Public Class Form1
             Dim el As New System.Diagnostics.EventLog
             el.Source = "PSConfigUtil"
             el.WriteEntry(msg, EventLogEntryType.Warning)
+            System.Environment.ExitCode = FAIL
             Return False
         End Try
         Return True
@@ -524,7 +525,7 @@ Public Class Form1
                 ' under /configuration/appSettings the path becomes
                 ' "/configuration/appSettings/add[@key='A']". An entry with the same key but other
                 ' values is therefore found and compared below.
-                strAttributes &= "@" & sourceAttributes(0).Name & "='" & sourceAttributes(0).Value & "']"
+                strAttributes &= "@" & sourceAttributes(0).Name & "=" & XPathLiteral(sourceAttributes(0).Value) & "]"
             End If
 #End Region
             Dim targetNode As XmlNode
@@ -553,7 +554,7 @@ Public Class Form1
                                         ' becomes "[@key='A' and @value='2']", and DeleteNode then
                                         ' selects exactly that target node.
                                         strAttributes = strAttributes.Remove(strAttributes.Length - 1)
-                                        strAttributes &= " and @" & anAttribute.Name & "='" & anAttribute.Value & "']"
+                                        strAttributes &= " and @" & anAttribute.Name & "=" & XPathLiteral(anAttribute.Value) & "]"
                                         Return strAttributes
                                     End If
                                 Next
@@ -583,8 +584,22 @@ Public Class Form1
         Catch ex As Exception
             If Not silent Then MsgBox("Error in NodeExists: " & ex.Message)
             If createLog Then WriteToLog("Error in NodeExists: " & ex.Message)
+            ' "1" leaves the target node as it is after a failed lookup. Any other code deletes or inserts.
+            Return "1"
         End Try
 
+    End Function
+#End Region
+
+#Region "XPathLiteral"
+    ''' <summary>
+    ''' Quotes an attribute value for an XPath predicate. XPath has no escape character, so a value
+    ''' holding an apostrophe goes in double quotes, and one holding both kinds is joined by concat().
+    ''' </summary>
+    Private Shared Function XPathLiteral(ByVal value As String) As String
+        If value.IndexOf("'") = -1 Then Return "'" & value & "'"
+        If value.IndexOf("""") = -1 Then Return """" & value & """"
+        Return "concat('" & value.Replace("'", "', ""'"", '") & "')"
     End Function
 #End Region
 
@@ -672,7 +687,7 @@ Public Class Form1
                 If attributes.Count > 0 AndAlso attributes.Item(0).Name.ToLower <> "xmlns" Then
                     strAttributes = "["
                     For i = 0 To attributes.Count - 1
-                        strAttributes &= "@" & attributes(i).Name & "='" & attributes(i).Value & "' and "
+                        strAttributes &= "@" & attributes(i).Name & "=" & XPathLiteral(attributes(i).Value) & " and "
                     Next
                 End If
                 'if there are no sourceNode child nodes exit the loop
@@ -688,13 +703,19 @@ Public Class Form1
                 Dim children As System.Xml.XmlNodeList = node.ChildNodes
                 For Each child As XmlNode In children
                     'append child node and attributes
-                    strAttributes &= prefix & child.Name
+                    If child.NodeType = XmlNodeType.Comment Then
+                        strAttributes &= "comment()"
+                    ElseIf child.NodeType = XmlNodeType.Element Then
+                        strAttributes &= prefix & child.Name
+                    Else
+                        strAttributes &= "text()"
+                    End If
                     Dim childAttributes As XmlAttributeCollection = child.Attributes
                     If Not childAttributes Is Nothing Then
                         If childAttributes.Count > 0 Then
                             strAttributes &= "["
                             For Each childAttribute As XmlAttribute In childAttributes
-                                strAttributes &= "@" & childAttribute.Name & "='" & childAttribute.Value & "' and "
+                                strAttributes &= "@" & childAttribute.Name & "=" & XPathLiteral(childAttribute.Value) & " and "
                             Next
                             strAttributes = strAttributes.Remove(strAttributes.LastIndexOf(" and "), 5)
                             strAttributes &= "] and "
@@ -1169,7 +1190,7 @@ Public Class Form1
                     If attributes.Count > 0 AndAlso attributes.Item(0).Name.ToLower <> "xmlns" Then
                         strAttributes = "["
                         For i As Integer = 0 To attributes.Count - 1
-                            strAttributes &= "@" & attributes(i).Name & "='" & attributes(i).Value & "' and "
+                            strAttributes &= "@" & attributes(i).Name & "=" & XPathLiteral(attributes(i).Value) & " and "
                         Next
                         If strAttributes.LastIndexOf(" and ") = strAttributes.Length - 5 Then
                             strAttributes = strAttributes.Remove(strAttributes.LastIndexOf(" and "), 5)
@@ -1225,7 +1246,7 @@ Public Class Form1
                             If attributes.Count > 0 AndAlso attributes.Item(0).Name.ToLower <> "xmlns" Then
                                 strAttributes = "["
                                 For i As Integer = 0 To attributes.Count - 1
-                                    strAttributes &= "@" & attributes(i).Name & "='" & attributes(i).Value & "' and "
+                                    strAttributes &= "@" & attributes(i).Name & "=" & XPathLiteral(attributes(i).Value) & " and "
                                 Next
                                 If strAttributes.LastIndexOf(" and ") = strAttributes.Length - 5 Then
                                     strAttributes = strAttributes.Remove(strAttributes.LastIndexOf(" and "), 5)
@@ -1280,7 +1301,7 @@ Public Class Form1
                 If attributes.Count > 0 AndAlso attributes.Item(0).Name.ToLower <> "xmlns" Then
                     strAttributes = "["
                     For i As Integer = 0 To attributes.Count - 1
-                        strAttributes &= "@" & attributes(i).Name & "='" & attributes(i).Value & "' and "
+                        strAttributes &= "@" & attributes(i).Name & "=" & XPathLiteral(attributes(i).Value) & " and "
                     Next
                     If strAttributes.LastIndexOf(" and ") = strAttributes.Length - 5 Then
                         strAttributes = strAttributes.Remove(strAttributes.LastIndexOf(" and "), 5)
@@ -1322,7 +1343,7 @@ Public Class Form1
             If xmlAttribute.Prefix = "" Then
                 For Each ns As Object In nsmgr
                     If ns <> "" AndAlso xmlAttribute.Value = nsmgr.LookupNamespace(ns) Then
-                        prefix = nsmgr.LookupPrefix(ns)
+                        prefix = ns
                         Exit For
                     End If
                 Next
@@ -1477,8 +1498,7 @@ Public Class Form1
             .ValidateNames = True
             .DereferenceLinks = True
             .InitialDirectory = "C:\"
-            .ShowDialog(Me)
-            If .FileName <> "" Then
+            If .ShowDialog(Me) = DialogResult.OK AndAlso .FileName <> "" Then
                 textBox.Text = .FileName.ToString
             End If
         End With
@@ -1499,8 +1519,7 @@ Public Class Form1
             End If
             .CheckPathExists = True
             .InitialDirectory = "C:\"
-            .ShowDialog(Me)
-            If .FileName <> "" Then
+            If .ShowDialog(Me) = DialogResult.OK AndAlso .FileName <> "" Then
                 textBox.Text = .FileName.ToString
             End If
         End With

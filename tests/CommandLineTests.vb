@@ -41,14 +41,27 @@ Public Class CommandLineTests
         Assert.Equal("3", Value(doc, "C"))
         Assert.NotNull(doc.SelectSingleNode("/configuration/runtime/*[local-name()='assemblyBinding']"))
         Assert.Equal(TargetXml, IO.File.ReadAllText(target))
+
+        ' A key holding an apostrophe still finds its own entry, and a failed lookup (the prefixed
+        ' attribute on the source root) deletes nothing.
+        Write("target.config", "<configuration><appSettings><add key=""A"" value=""1"" /><add key=""it's"" value=""old"" /></appSettings></configuration>")
+        Write("source.config", "<configuration xmlns:xdt=""urn:x""><appSettings><add key=""it's"" value=""new"" /><add key=""C"" value=""3"" /></appSettings></configuration>")
+        Assert.Equal(0, Run("/sf=" & Pathed("source.config"), "/tf=" & target))
+        doc = Load("target.config")
+        Assert.Equal("1", Value(doc, "A"))
+        Assert.Equal("new", doc.SelectSingleNode("/configuration/appSettings/add[@key=""it's""]/@value").Value)
+        Assert.Equal("3", Value(doc, "C"))
+        Assert.Equal(3, doc.SelectNodes("/configuration/appSettings/add").Count)
     End Sub
 
     <Fact>
     Public Sub MergeInPlaceWithShortSwitches()
-        Write("target.config", TargetXml)
-        Write("source.config", SourceXml)
-        Assert.Equal(0, Run("/sf=" & Pathed("source.config"), "/tf=" & Pathed("target.config")))
-        Dim doc As XmlDocument = Load("target.config")
+        ' "/logs" inside a path is no switch.
+        Directory.CreateDirectory(Pathed("logs"))
+        Write("logs/target.config", TargetXml)
+        Write("logs/source.config", SourceXml)
+        Assert.Equal(0, Run("/sf=" & Pathed("logs/source.config"), "/tf=" & Pathed("logs/target.config")))
+        Dim doc As XmlDocument = Load("logs/target.config")
         Assert.Equal("new", Value(doc, "A"))
         Assert.Equal("3", Value(doc, "C"))
     End Sub
@@ -58,13 +71,14 @@ Public Class CommandLineTests
         Const Admin As String = "<location path=""admin""><system.web><authorization><deny users=""?"" /></authorization></system.web></location>"
         Write("target.config", "<configuration>" & Admin & "<location path=""other""><appSettings /></location></configuration>")
         Write("source.config", "<configuration>" & Admin & "<location path=""api""><system.web><authorization><allow users=""*"" /></authorization></system.web></location>" &
-            "<location path=""other""><system.web /></location></configuration>")
+            "<location path=""other""><system.web /></location><location path=""note""><!-- kept --><appSettings /></location></configuration>")
         Assert.Equal(0, Run("/sf=" & Pathed("source.config"), "/tf=" & Pathed("target.config")))
         Dim doc As XmlDocument = Load("target.config")
         Assert.Equal(1, doc.SelectNodes("/configuration/location[@path='admin']").Count)
         Assert.Equal(1, doc.SelectNodes("/configuration/location[@path='api']/system.web/authorization/allow").Count)
         ' A section whose content differs is added beside the one with the same attributes.
         Assert.Equal(2, doc.SelectNodes("/configuration/location[@path='other']").Count)
+        Assert.NotNull(doc.SelectSingleNode("/configuration/location[@path='note']/comment()"))
     End Sub
 
     <Fact>
@@ -133,6 +147,9 @@ Public Class CommandLineTests
 
         Assert.Equal(1, Run("/sf=" & bad, "/tf=" & target, "/logfile=" & Pathed("e4.log")))
         Assert.Contains("MergeFiles failure", IO.File.ReadAllText(Pathed("e4.log")))
+
+        ' /l without a target has nowhere to put the log.
+        Assert.Equal(1, Run("/sf=" & source, "/l"))
 
         Assert.Equal(TargetXml, IO.File.ReadAllText(target))
         Assert.Equal(SourceXml, IO.File.ReadAllText(source))

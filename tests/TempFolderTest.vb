@@ -1,6 +1,5 @@
 ''' <summary>
-''' Gives each test its own folder under the temp path. Its name and the file names the tests use
-''' start with no switch name, since the program scans every argument for the switches.
+''' Gives each test its own folder under the temp path.
 ''' </summary>
 Public MustInherit Class TempFolderTest
     Implements IDisposable
