@@ -845,13 +845,13 @@ Public Class Form1
         Dim hasNamespace As Boolean = False
         Dim restoreXMLDoc As New XmlDocument
         Dim i As Integer
-        ' iSuffix marks the last step reached and is shown as "Debug line" in the error message.
-        Dim iSuffix As Integer = 0
+        ' debugLine marks the last step reached and is shown as "Debug line" in the error message.
+        Dim debugLine As Integer = 0
         Try
             xPaths = SplitXPath(xpath)
             If Not xPaths Is Nothing Then
                 Dim attributeXML As String
-                Dim firstBracket, secondBracket As Integer()
+                Dim nameStart, valueStart As Integer()
                 Dim attribCount As Integer
                 Dim xPathSubstring As String
                 Dim tempAttrib As Integer
@@ -859,7 +859,7 @@ Public Class Form1
                 ' below.
                 For i = 0 To xPaths.Length - 2
                     attributeXML = ""
-                    iSuffix = 1
+                    debugLine = 1
                     If xPaths(i).IndexOf("ns:") > -1 Then
                         If hasNamespace Then
                             xPaths(i) = xPaths(i).Replace("ns:", "")
@@ -872,18 +872,18 @@ Public Class Form1
                             hasNamespace = True
                         End If
                     End If
-                    iSuffix = 2
+                    debugLine = 2
                     'extract xml for the attribute and its node
                     If xPaths(i).IndexOf("[@") > 0 Then
                         xPathSubstring = xPaths(i).Substring(xPaths(i).IndexOf("@"))
                         attribCount = 0
                         'count the number of attributes in the xPath
                         Do While xPathSubstring.IndexOf("@") > -1
-                            ReDim Preserve firstBracket(attribCount)
-                            ReDim Preserve secondBracket(attribCount)
-                            firstBracket(attribCount) = xPathSubstring.IndexOf("@") + 1
-                            secondBracket(attribCount) = xPathSubstring.IndexOf("='") + 2
-                            xPathSubstring = xPathSubstring.Substring(secondBracket(attribCount))
+                            ReDim Preserve nameStart(attribCount)
+                            ReDim Preserve valueStart(attribCount)
+                            nameStart(attribCount) = xPathSubstring.IndexOf("@") + 1
+                            valueStart(attribCount) = xPathSubstring.IndexOf("='") + 2
+                            xPathSubstring = xPathSubstring.Substring(valueStart(attribCount))
                             If xPathSubstring.IndexOf("@") > -1 Then
                                 xPathSubstring = xPathSubstring.Substring(xPathSubstring.IndexOf("@"))
                             End If
@@ -892,16 +892,16 @@ Public Class Form1
                         'remove attribute(s) from the xPath
                         tempAttrib = 0
                         xPathSubstring = xPaths(i).Substring(xPaths(i).IndexOf("@"))
-                        iSuffix = 3
-                        Do Until tempAttrib >= firstBracket.Length
-                            attributeXML = attributeXML & " " & xPathSubstring.Substring(firstBracket(tempAttrib), (secondBracket(tempAttrib) - firstBracket(tempAttrib) - 2)) & "=""" & xPathSubstring.Substring(secondBracket(tempAttrib), xPathSubstring.IndexOf("'", secondBracket(tempAttrib)) - secondBracket(tempAttrib)) & """"
+                        debugLine = 3
+                        Do Until tempAttrib >= nameStart.Length
+                            attributeXML = attributeXML & " " & xPathSubstring.Substring(nameStart(tempAttrib), (valueStart(tempAttrib) - nameStart(tempAttrib) - 2)) & "=""" & xPathSubstring.Substring(valueStart(tempAttrib), xPathSubstring.IndexOf("'", valueStart(tempAttrib)) - valueStart(tempAttrib)) & """"
                             tempAttrib += 1
-                            If tempAttrib < firstBracket.Length Then
-                                xPathSubstring = xPathSubstring.Substring(secondBracket(tempAttrib))
+                            If tempAttrib < nameStart.Length Then
+                                xPathSubstring = xPathSubstring.Substring(valueStart(tempAttrib))
                                 xPathSubstring = xPathSubstring.Substring(xPathSubstring.IndexOf("@"))
                             End If
                         Loop
-                        iSuffix = 4
+                        debugLine = 4
                         xPaths(i) = xPaths(i).Substring(0, xPaths(i).Length - (xPaths(i).Length - xPaths(i).IndexOf("[@")))
                     End If
                     If xPaths(i) <> "" Then
@@ -914,16 +914,16 @@ Public Class Form1
                         xpR = "</" & xPaths(i) & ">" & xpR
                     End If
                 Next
-                iSuffix = 5
+                debugLine = 5
                 Dim restoreXMLDFrag As XmlDocumentFragment = restoreDoc.CreateDocumentFragment
                 Dim restoreXMLFragNode As XmlNode = restoreDoc.SelectSingleNode("/operation")
-                iSuffix = 6
+                debugLine = 6
                 restoreXMLDFrag.InnerXml = "<" & method & ">" & xp & xpR & "</" & method & ">"
                 restoreXMLDoc.LoadXml("<operation/>")
-                iSuffix = 7
+                debugLine = 7
                 Dim restoreXMLDocNode As XmlNode = restoreXMLDoc.SelectSingleNode("/operation")
                 restoreXMLDocNode.AppendChild(restoreXMLDoc.ImportNode(restoreXMLDFrag, True))
-                iSuffix = 8
+                debugLine = 8
                 If hasNamespace Then
                     ' With a namespace, the parent path keeps its "ns:" steps and resolves through
                     ' XMLNameSpace. Without one, GetXPathSubstring strips the last step.
@@ -931,20 +931,20 @@ Public Class Form1
                 Else
                     restoreXMLDocNode = restoreXMLDoc.SelectSingleNode("/operation/" & method & GetXPathSubstring(xpath))
                 End If
-                iSuffix = 9
+                debugLine = 9
                 restoreXMLDocNode.AppendChild(restoreXMLDoc.ImportNode(xnode, True))
                 If hasNamespace Then
                     restoreXMLDocNode = restoreXMLDoc.SelectSingleNode("/operation/" & method, XMLNameSpace)
                 Else
                     restoreXMLDocNode = restoreXMLDoc.SelectSingleNode("/operation/" & method)
                 End If
-                iSuffix = 10
+                debugLine = 10
                 ' The entry is built in the scratch document restoreXMLDoc and then imported,
                 ' because a node from one XmlDocument cannot be appended to another directly.
                 restoreXMLFragNode.AppendChild(restoreDoc.ImportNode(restoreXMLDocNode, True))
             End If
         Catch ex As Exception
-            If Not silent Then MsgBox("Error in building restore file: " & ex.Message & " Debug line: " & iSuffix.ToString & vbCrLf & "xPath = " & xpath & vbCrLf & "xNode = " & xnode.InnerXml, MsgBoxStyle.Critical)
+            If Not silent Then MsgBox("Error in building restore file: " & ex.Message & " Debug line: " & debugLine.ToString & vbCrLf & "xPath = " & xpath & vbCrLf & "xNode = " & xnode.InnerXml, MsgBoxStyle.Critical)
             If createLog Then WriteToLog("Error in building restore file: " & ex.Message)
         End Try
     End Function
@@ -954,14 +954,14 @@ Public Class Form1
     Private Shared Function GetXPathSubstring(ByVal xpath As String) As String
         Try
             Dim xpathStr As String = ""
-            Dim bFirstBracket As Integer = 0
+            Dim iFirstBracket As Integer = 0
             Dim iCutPoint As Integer = 0
             Dim iNextBracket As Integer = 0
             If xpath.Contains("[") Then
-                bFirstBracket = xpath.IndexOf("[")
-                iNextBracket = xpath.IndexOf("]", bFirstBracket)
+                iFirstBracket = xpath.IndexOf("[")
+                iNextBracket = xpath.IndexOf("]", iFirstBracket)
                 iCutPoint = xpath.LastIndexOf("/")
-                If iCutPoint > bFirstBracket And iCutPoint < iNextBracket Then
+                If iCutPoint > iFirstBracket And iCutPoint < iNextBracket Then
                     xpathStr = xpath.Substring(0, xpath.Length - (xpath.Length - xpath.IndexOf("[")))
                     xpath = xpathStr
                 End If
@@ -1140,17 +1140,17 @@ Public Class Form1
         End Try
     End Function
     Private Shared Function MoveUpPath(ByVal xPath As String) As String
-        Dim iBracketCount As Integer
+        Dim iLastBracket As Integer
         Dim iCutPoint As Integer
         Try
             While xPath.IndexOf("[") > -1
-                iBracketCount = xPath.LastIndexOf("[")
+                iLastBracket = xPath.LastIndexOf("[")
                 Dim iNextBracket As Integer = xPath.LastIndexOf("]")
                 iCutPoint = xPath.LastIndexOf("/")
-                If iCutPoint < iBracketCount Then
-                    xPath = xPath.Substring(0, iBracketCount)
-                ElseIf iCutPoint > iBracketCount And iCutPoint < iNextBracket Then
-                    xPath = xPath.Substring(0, iBracketCount)
+                If iCutPoint < iLastBracket Then
+                    xPath = xPath.Substring(0, iLastBracket)
+                ElseIf iCutPoint > iLastBracket And iCutPoint < iNextBracket Then
+                    xPath = xPath.Substring(0, iLastBracket)
                 Else
                     Exit While
                 End If
@@ -1396,9 +1396,9 @@ Public Class Form1
         Try
             Dim xPath As String
             Dim xNode As XmlNode
-            Dim xNodes As XmlNode
+            Dim firstElement As XmlNode
             xPath = "/configuration"
-            xNodes = Nothing
+            firstElement = Nothing
             xNode = Nothing
             If Not XmlNameSpace Is Nothing Then
                 xNode = targetDoc.SelectSingleNode(xPath, XmlNameSpace)
@@ -1409,18 +1409,18 @@ Public Class Form1
                 Dim NodeList As XmlNodeList = xNode.ChildNodes
                 For i As Integer = 0 To NodeList.Count - 1
                     Dim node As XmlNode = NodeList(i)
-                    ' xNodes holds the first element child of configuration, so leading comments
+                    ' firstElement holds the first element child of configuration, so leading comments
                     ' are passed over.
-                    If node.NodeType = XmlNodeType.Element And xNodes Is Nothing Then
-                        xNodes = node
-                        If xNodes.Name.ToLower = "configsections" Then
+                    If node.NodeType = XmlNodeType.Element And firstElement Is Nothing Then
+                        firstElement = node
+                        If firstElement.Name.ToLower = "configsections" Then
                             Exit For
                         End If
                     End If
                     If node.Name.ToLower = "configsections" Then
                         ' InsertBefore on a node already in the tree moves it, so configSections
                         ' is not duplicated.
-                        xNode.InsertBefore(node, xNodes)
+                        xNode.InsertBefore(node, firstElement)
                         Exit For
                     End If
                 Next

@@ -27,8 +27,8 @@ Module Module1
                       "[/logfile=c:/directory/file5.log]" & vbCrLf, MsgBoxStyle.Exclamation)
                 Else
                     ' Only the program path is present, so open the window modally.
-                    Dim fnd As Form = New Form1
-                    fnd.ShowDialog()
+                    Dim mainForm As Form = New Form1
+                    mainForm.ShowDialog()
                 End If
 
             End If
