@@ -5,8 +5,6 @@ Imports System.Xml
 ''' such as silent, createLog and logfileLoc persist until overwritten.
 ''' </summary>
 Public Class Form1
-    'I. Form Variables and Code
-
     'Global variable declaration
     Private Shared sourceDoc As XmlDocument
     Private Shared targetDoc As XmlDocument
@@ -54,19 +52,17 @@ Public Class Form1
     ''' </summary>
     Public Shared Function ProcessCommandLine(ByVal args() As String) As Boolean
         ' i records the last check reached and is reported as "Code index" when an exception is
-        ' caught. It starts at SUCCESS, which is 0.
-        Dim i As Integer = SUCCESS
+        ' caught.
+        Dim i As Integer = 0
         Dim argStr As String = "args: "
         Try
             Dim xmlFileName As String = ""
-            Dim bHaltPatch As Boolean = False
             Dim sourceFileName As String = ""
             Dim outputFile As String = ""
             Dim restoreFile As String = ""
-            Dim log As Boolean = False
             For Each arg As String In args
                 If arg = "/?" Then
-                    PSConfigUtil.Form1.DisplayHelp(False)
+                    DisplayHelp(False)
                     Return False
                 Else
                     argStr &= arg & " "
@@ -252,7 +248,7 @@ Public Class Form1
             If ex.InnerException IsNot Nothing Then
                 msg &= " " & ex.InnerException.Message
             End If
-            msg &= vbCrLf & "Code index: " & CType(i, String) & vbCrLf & "Args: " & argStr
+            msg &= vbCrLf & "Code index: " & i & vbCrLf & "Args: " & argStr
             If Not silent Then MsgBox("PSConfigUtil failed: Error verifying parameters: " & msg, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly)
             If createLog Then WriteToLog("PSConfigUtil failed: Error verifying parameters: " & msg)
             ' Parameter failures are also written to the Windows event log as a warning under the
@@ -336,7 +332,7 @@ Public Class Form1
                     restoreDoc = New XmlDocument
                     ' The restore root is <operation>, the same root PatchFile expects, so the
                     ' restore file can be applied as an instruction file.
-                    restoreDoc.LoadXml("<" & "operation" & "/>")
+                    restoreDoc.LoadXml("<operation/>")
                 End If
             End If
             If IO.File.Exists(sourceFile) Then
@@ -865,10 +861,9 @@ Public Class Form1
                             xPaths(i) = xPaths(i).Replace("ns:", "")
                         Else
                             xPaths(i) = xPaths(i).Replace("ns:", "")
-                            Dim Prefix As String = "ns"
                             ' Only the first namespaced step carries the xmlns declaration.
                             ' Wrapper elements inside it take that namespace as their default.
-                            xPaths(i) = xPaths(i) & " xmlns=""" & XMLNameSpace.LookupNamespace(Prefix) & """"
+                            xPaths(i) = xPaths(i) & " xmlns=""" & XMLNameSpace.LookupNamespace("ns") & """"
                             hasNamespace = True
                         End If
                     End If
@@ -1036,7 +1031,7 @@ Public Class Form1
                 If IO.Directory.Exists(restorefile_fi.DirectoryName) Then
                     createRestoreFile = True
                     restoreDoc = New XmlDocument
-                    restoreDoc.LoadXml("<" & "operation" & "/>")
+                    restoreDoc.LoadXml("<operation/>")
                 End If
             End If
             If IO.File.Exists(xmlFile) Then
@@ -1109,7 +1104,6 @@ Public Class Form1
     Private Shared Function RemoveNodes(ByRef targetDoc As XmlDocument, ByVal sourceNode As XmlNode, ByVal xpath As String) As Boolean
         Try
             Dim children As XmlNodeList = sourceNode.ChildNodes
-            Dim xp As String = ""
             Dim xpaths As New ArrayList
             ' Passed ByRef so GetXPaths can create it when the instruction carries an xmlns.
             Dim XmlNameSpace As XmlNamespaceManager = Nothing
@@ -1499,7 +1493,7 @@ Public Class Form1
             .DereferenceLinks = True
             .InitialDirectory = "C:\"
             If .ShowDialog(Me) = DialogResult.OK AndAlso .FileName <> "" Then
-                textBox.Text = .FileName.ToString
+                textBox.Text = .FileName
             End If
         End With
     End Sub
@@ -1520,7 +1514,7 @@ Public Class Form1
             .CheckPathExists = True
             .InitialDirectory = "C:\"
             If .ShowDialog(Me) = DialogResult.OK AndAlso .FileName <> "" Then
-                textBox.Text = .FileName.ToString
+                textBox.Text = .FileName
             End If
         End With
     End Sub
